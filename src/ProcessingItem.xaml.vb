@@ -440,7 +440,7 @@ Public Class ProcessingItem
 
         ' Source and Destination themselves are never marked IsDeprecated, so the return search
         ' can start and end at them.
-        Do While (PathContructor <> Source) And (PathContructor IsNot Nothing)
+        Do While (PathContructor IsNot Nothing) AndAlso (PathContructor <> Source)
             VertexList.AddFirst(PathContructor)
             PathContructor.IsDeprecated = True
 
