@@ -174,10 +174,10 @@ Public Class ProcessingItem
                 For i = 0 To 2
                     Dim j As Integer = (i + 1) Mod 3
                     ' Face indices in the file are 1-based, hence the "- 1". Example: an edge of
-                    ' length 2.5 with Gamma 1 gives 2.5 Mod 1 = 0.5, Ceiling 1, so n = 0 and no
-                    ' interior point. A length that is an exact multiple of Gamma gives remainder
-                    ' 0 and n = -1, which the next check rejects.
-                    Dim n As Integer = Math.Ceiling(Vertex.EuclidieanDistance(Graph(RawFace(i) - 1), Graph(RawFace(j) - 1)) Mod Gamma) - 1
+                    ' length 2.5 with Gamma 1 gives 2.5 / 1 = 2.5, Ceiling 3, so n = 2 interior
+                    ' points and no step longer than Gamma. An edge of length 0 gives n = -1,
+                    ' which the next check rejects.
+                    Dim n As Integer = Math.Ceiling(Vertex.EuclidieanDistance(Graph(RawFace(i) - 1), Graph(RawFace(j) - 1)) / Gamma) - 1
                     If n < 0 Then
                         MessageBox.Show("Ganerated an invalid Steiner point.", "Exception", MessageBoxButton.OK, MessageBoxImage.Error)
                         End
