@@ -177,7 +177,7 @@ Public Class ProcessingItem
                     ' length 2.5 with Gamma 1 gives 2.5 / 1 = 2.5, Ceiling 3, so n = 2 interior
                     ' points and no step longer than Gamma. An edge of length 0 gives n = -1,
                     ' which the next check rejects.
-                    Dim n As Integer = Math.Ceiling(Vertex.EuclidieanDistance(Graph(RawFace(i) - 1), Graph(RawFace(j) - 1)) / Gamma) - 1
+                    Dim n As Integer = Math.Ceiling(Vertex.EuclideanDistance(Graph(RawFace(i) - 1), Graph(RawFace(j) - 1)) / Gamma) - 1
                     If n < 0 Then
                         MessageBox.Show("Ganerated an invalid Steiner point.", "Exception", MessageBoxButton.OK, MessageBoxImage.Error)
                         End
@@ -231,20 +231,20 @@ Public Class ProcessingItem
         Loop
         FileReader.Close()
 
-        Dim VertexParisDistance As Double = 0
-        Dim VertexParisDistanceCNT As Integer = 0
+        Dim VertexPairDistance As Double = 0
+        Dim VertexPairDistanceCNT As Integer = 0
         ' Steiner points are appended after all original vertices, so the first Graph.Count - CNT
         ' entries are the originals. With no neighbors at all, the average below is 0 / 0, which
         ' gives NaN.
         For i = 0 To Graph.Count - CNT - 1
             For j = 0 To Graph(i).Neighbors.Count - 1
-                VertexParisDistance = VertexParisDistance + Vertex.EuclidieanDistance(Graph(i), Graph(i).Neighbors(j))
+                VertexPairDistance = VertexPairDistance + Vertex.EuclideanDistance(Graph(i), Graph(i).Neighbors(j))
             Next
-            VertexParisDistanceCNT = VertexParisDistanceCNT + Graph(i).Neighbors.Count
+            VertexPairDistanceCNT = VertexPairDistanceCNT + Graph(i).Neighbors.Count
         Next
 
         Console.Append("Average vertex paris distance: ")
-        Console.AppendLine(VertexParisDistance / VertexParisDistanceCNT)
+        Console.AppendLine(VertexPairDistance / VertexPairDistanceCNT)
 
         Console.Append("Total number of Steiner points: ")
         Console.AppendLine(CNT)
@@ -342,14 +342,14 @@ Public Class ProcessingItem
 
             Dim NextNeighbor As LinkedListNode(Of Vertex) = PairedVertex.Value.Neighbors.First
             For NeighborNumber = 1 To PairedVertex.Value.Neighbors.Count
-                Dim SolutionCost As Double = PairedVertex.Value.Cost + Vertex.EuclidieanDistance(PairedVertex.Value, NextNeighbor.Value)
+                Dim SolutionCost As Double = PairedVertex.Value.Cost + Vertex.EuclideanDistance(PairedVertex.Value, NextNeighbor.Value)
                 ' Relaxing from a vertex still at Double.MaxValue yields a sum that rounds back to
                 ' Double.MaxValue and is not smaller, so unreached vertices never update their
                 ' neighbors.
                 If SolutionCost < NextNeighbor.Value.Cost Then
                     Heap.Remove(New Key(NextNeighbor.Value.Identity, NextNeighbor.Value.Cost))
                     NextNeighbor.Value.Cost = SolutionCost
-                    NextNeighbor.Value.Precessor = PairedVertex.Value
+                    NextNeighbor.Value.Predecessor = PairedVertex.Value
                     Heap.Add(New Key(NextNeighbor.Value.Identity, SolutionCost), NextNeighbor.Value)
                 End If
                 NextNeighbor = NextNeighbor.Next
@@ -362,15 +362,15 @@ Public Class ProcessingItem
         Distance = 0
 
         Dim ShortestPathByVertexSchema As New LinkedList(Of Vertex)
-        Dim PathContructor As Vertex = Destination
+        Dim PathConstructor As Vertex = Destination
         ' The walk ends at the first vertex with no predecessor. A Distance of 0 means Destination
         ' had none, so the walk never left it.
-        Do While (PathContructor.Precessor IsNot Nothing)
-            ShortestPathByVertexSchema.AddFirst(PathContructor)
-            Distance = Distance + Vertex.EuclidieanDistance(PathContructor, PathContructor.Precessor)
-            PathContructor = PathContructor.Precessor
+        Do While (PathConstructor.Predecessor IsNot Nothing)
+            ShortestPathByVertexSchema.AddFirst(PathConstructor)
+            Distance = Distance + Vertex.EuclideanDistance(PathConstructor, PathConstructor.Predecessor)
+            PathConstructor = PathConstructor.Predecessor
         Loop
-        ShortestPathByVertexSchema.AddFirst(PathContructor)
+        ShortestPathByVertexSchema.AddFirst(PathConstructor)
 
         If PrintResult = True Then
             Console.AppendLine("Shortest path from " & Source.ToString & " to " & Destination.ToString)
@@ -385,7 +385,7 @@ Public Class ProcessingItem
             If Distance = 0 Then
                 MessageBox.Show("Distance = 0", "Wrong Input Manner", MessageBoxButton.OK, MessageBoxImage.Exclamation)
                 For i = 0 To Graph.Count - 1
-                    If Graph(i).Precessor Is Nothing Then
+                    If Graph(i).Predecessor Is Nothing Then
                         Console.AppendLine("  " & Graph(i).ToString)
                     End If
                 Next
@@ -423,11 +423,11 @@ Public Class ProcessingItem
 
             Dim NextNeighbor As LinkedListNode(Of Vertex) = PairedVertex.Value.Neighbors.First
             For NeighborNumber = 1 To PairedVertex.Value.Neighbors.Count
-                Dim SolutionCost As Double = PairedVertex.Value.Cost + Vertex.EuclidieanDistance(PairedVertex.Value, NextNeighbor.Value)
+                Dim SolutionCost As Double = PairedVertex.Value.Cost + Vertex.EuclideanDistance(PairedVertex.Value, NextNeighbor.Value)
                 If SolutionCost < NextNeighbor.Value.Cost Then
                     Heap.Remove(New Key(NextNeighbor.Value.Identity, NextNeighbor.Value.Cost))
                     NextNeighbor.Value.Cost = SolutionCost
-                    NextNeighbor.Value.Precessor = PairedVertex.Value
+                    NextNeighbor.Value.Predecessor = PairedVertex.Value
                     Heap.Add(New Key(NextNeighbor.Value.Identity, SolutionCost), NextNeighbor.Value)
                 End If
                 NextNeighbor = NextNeighbor.Next
@@ -436,35 +436,35 @@ Public Class ProcessingItem
 
         Dim VertexList As New LinkedList(Of Vertex)
         VertexList.AddFirst(Destination)
-        Dim PathContructor As Vertex = Destination.Precessor
+        Dim PathConstructor As Vertex = Destination.Predecessor
 
         ' Source and Destination themselves are never marked IsDeprecated, so the return search
         ' can start and end at them.
-        Do While (PathContructor IsNot Nothing) AndAlso (PathContructor <> Source)
-            VertexList.AddFirst(PathContructor)
-            PathContructor.IsDeprecated = True
+        Do While (PathConstructor IsNot Nothing) AndAlso (PathConstructor <> Source)
+            VertexList.AddFirst(PathConstructor)
+            PathConstructor.IsDeprecated = True
 
-            Dim NextNeighbor As LinkedListNode(Of Vertex) = PathContructor.Neighbors.First
+            Dim NextNeighbor As LinkedListNode(Of Vertex) = PathConstructor.Neighbors.First
             While NextNeighbor IsNot Nothing
                 NextNeighbor.Value.Neighbors.Remove(NextNeighbor.Value)
                 NextNeighbor = NextNeighbor.Next
             End While
 
-            PathContructor = PathContructor.Precessor
+            PathConstructor = PathConstructor.Predecessor
         Loop
         VertexList.AddFirst(Source)
 
         Destination.Cost = 0
         ' Predecessors from the first search are cleared so the return path is built only from
         ' links set by the second search.
-        Destination.Precessor = Nothing
+        Destination.Predecessor = Nothing
         Heap.Clear()
         Heap.Add(New Key(Destination.Identity, 0), Destination)
 
         For i = 0 To Graph.Count - 1
             If Graph(i).Identity <> Destination.Identity Then
                 Graph(i).Cost = Double.MaxValue
-                Graph(i).Precessor = Nothing
+                Graph(i).Predecessor = Nothing
                 Heap.Add(New Key(Graph(i).Identity, Double.MaxValue), Graph(i))
             End If
         Next
@@ -485,11 +485,11 @@ Public Class ProcessingItem
 
             Dim NextNeighbor As LinkedListNode(Of Vertex) = PairedVertex.Value.Neighbors.First
             For NeighborNumber = 1 To PairedVertex.Value.Neighbors.Count
-                Dim SolutionCost As Double = PairedVertex.Value.Cost + Vertex.EuclidieanDistance(PairedVertex.Value, NextNeighbor.Value)
+                Dim SolutionCost As Double = PairedVertex.Value.Cost + Vertex.EuclideanDistance(PairedVertex.Value, NextNeighbor.Value)
                 If SolutionCost < NextNeighbor.Value.Cost Then
                     Heap.Remove(New Key(NextNeighbor.Value.Identity, NextNeighbor.Value.Cost))
                     NextNeighbor.Value.Cost = SolutionCost
-                    NextNeighbor.Value.Precessor = PairedVertex.Value
+                    NextNeighbor.Value.Predecessor = PairedVertex.Value
                     Heap.Add(New Key(NextNeighbor.Value.Identity, SolutionCost), NextNeighbor.Value)
                 End If
                 NextNeighbor = NextNeighbor.Next
@@ -500,13 +500,13 @@ Public Class ProcessingItem
 
         ' The walk from Source stops at Destination, whose predecessor is Nothing. That leaves
         ' Destination out, so it is added in front, giving Destination first and Source last.
-        Dim ShortestCycleDiscomposedByVertexSchema As New LinkedList(Of Vertex)
-        Dim PathContructor_ As Vertex = Source
-        Do While PathContructor_.Precessor IsNot Nothing
-            ShortestCycleDiscomposedByVertexSchema.AddFirst(PathContructor_)
-            PathContructor_ = PathContructor_.Precessor
+        Dim ShortestCycleDecomposedByVertexSchema As New LinkedList(Of Vertex)
+        Dim PathConstructor_ As Vertex = Source
+        Do While PathConstructor_.Predecessor IsNot Nothing
+            ShortestCycleDecomposedByVertexSchema.AddFirst(PathConstructor_)
+            PathConstructor_ = PathConstructor_.Predecessor
         Loop
-        ShortestCycleDiscomposedByVertexSchema.AddFirst(Destination)
+        ShortestCycleDecomposedByVertexSchema.AddFirst(Destination)
 
         If PrintResult = True Then
             ' Distance is only recomputed on the printed run; later timed runs leave the first
@@ -522,17 +522,17 @@ Public Class ProcessingItem
 
             While NextVertex IsNot Nothing
                 Console.AppendLine("  " & NextVertex.Value.ToString)
-                Distance = Distance + Vertex.EuclidieanDistance(NextVertex.Value, NextVertex.Previous.Value)
+                Distance = Distance + Vertex.EuclideanDistance(NextVertex.Value, NextVertex.Previous.Value)
                 NextVertex = NextVertex.Next
             End While
 
             ' The return list starts at Destination, which was printed last above. Starting at its
             ' second node still counts the segment from Destination.
-            NextVertex = ShortestCycleDiscomposedByVertexSchema.First.Next
+            NextVertex = ShortestCycleDecomposedByVertexSchema.First.Next
 
             While NextVertex IsNot Nothing
                 Console.AppendLine("  " & NextVertex.Value.ToString)
-                Distance = Distance + Vertex.EuclidieanDistance(NextVertex.Value, NextVertex.Previous.Value)
+                Distance = Distance + Vertex.EuclideanDistance(NextVertex.Value, NextVertex.Previous.Value)
                 NextVertex = NextVertex.Next
             End While
             Console.AppendLine("Total length of shortest cycle: " & Distance)

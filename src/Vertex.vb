@@ -4,7 +4,7 @@ Public Class Vertex
     Public Coordinate(2) As Double
     Public Neighbors As LinkedList(Of Vertex)
     Public Cost As Double
-    Public Precessor As Vertex
+    Public Predecessor As Vertex
     Public IsOriginal As Boolean = False
     Public IsDeprecated As Boolean = False
 
@@ -86,7 +86,7 @@ Public Class Vertex
     End Operator
 
     '===============Class Methods===================
-    Public Shared Function EuclidieanDistance(ByVal This As Vertex, ByVal That As Vertex) As Double
+    Public Shared Function EuclideanDistance(ByVal This As Vertex, ByVal That As Vertex) As Double
         ' For example, (0, 0, 0) to (3, 4, 0) gives 5.
         Return Math.Sqrt(Math.Pow(This.Coordinate(0) - That.Coordinate(0), 2) + Math.Pow(This.Coordinate(1) - That.Coordinate(1), 2) + Math.Pow(This.Coordinate(2) - That.Coordinate(2), 2))
     End Function

@@ -19,7 +19,7 @@ Public Class VertexTests
     <Fact>
     Public Sub MeasuresDistanceAndNumbersFromOne()
         Dim Origin As New Vertex(0, 0, 0, 0)
-        Assert.Equal(5, Vertex.EuclidieanDistance(Origin, New Vertex(1, 3, 4, 0)))
+        Assert.Equal(5, Vertex.EuclideanDistance(Origin, New Vertex(1, 3, 4, 0)))
 
         Dim Steiner As New Vertex(0, 1, 2, 3)
         Assert.Equal("1* (1, 2, 3)", Steiner.ToString)
