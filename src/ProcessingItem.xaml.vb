@@ -17,7 +17,7 @@ Public Class ProcessingItem
     Dim Distance As Double
     Dim Heap As New SortedDictionary(Of Key, Vertex)
 
-    Private Delegate Sub InfoGenerator(ByVal AverageElapseTime As Double, ByVal VertexCount As Integer)
+    Private Delegate Sub InfoGenerator(ByVal AverageElapseTime As Double, ByVal SteinerPointCount As Integer)
     Private Delegate Sub StatusSetter(ByVal Text As String)
     Private Delegate Sub Stub()
 
@@ -73,8 +73,8 @@ Public Class ProcessingItem
         End If
     End Sub
 
-    Private Sub ShowInfographic(AverageElapseTime As Double, VertexCount As Integer)
-        Dim Infographics As New Infographic(AverageElapseTime, VertexCount, Distance, Gamma)
+    Private Sub ShowInfographic(AverageElapseTime As Double, SteinerPointCount As Integer)
+        Dim Infographics As New Infographic(AverageElapseTime, SteinerPointCount, Distance, Gamma)
 
         ' An AxisNumber outside 0 to 2 keeps the bar's default brushes.
         Select Case AxisNumber
@@ -124,7 +124,7 @@ Public Class ProcessingItem
         Dim MinKey As Double = Double.MaxValue
         Dim MaxVertex As Vertex = Nothing
         Dim MinVertex As Vertex = Nothing
-        Dim CNT As Integer = 0
+        Dim SteinerPointCount As Integer = 0
 
         Status.Dispatcher.Invoke(New StatusSetter(AddressOf SetStatus), "Loading data from file..")
         Dim FileReader As PolyhedronReader
@@ -136,10 +136,10 @@ Public Class ProcessingItem
         FileReader = New PolyhedronReader(FilePath)
         Do While (FileReader.ReadLine(tag, value))
             If (tag.Equals("v")) Then
-                Dim Vertices() As Double = value
+                Dim Coordinates() As Double = value
                 ' Identity is the vertex's index in Graph, so Graph(v.Identity) returns v; the
                 ' VertexHash lookup below relies on this.
-                Dim VertexPointer As New Vertex(Graph.Count, Vertices(0) * Coefficient, Vertices(1) * Coefficient, Vertices(2) * Coefficient)
+                Dim VertexPointer As New Vertex(Graph.Count, Coordinates(0) * Coefficient, Coordinates(1) * Coefficient, Coordinates(2) * Coefficient)
                 VertexPointer.IsOriginal = True
                 Graph.Add(VertexPointer)
                 ' Strict comparisons keep the first vertex met on a tie; a file with no "v" lines
@@ -191,16 +191,16 @@ Public Class ProcessingItem
                     For k = 1 To n
                         Points(k) = New Vertex(Graph.Count, Graph(RawFace(i) - 1).Coordinate(0) + k * (Graph(RawFace(j) - 1).Coordinate(0) - Graph(RawFace(i) - 1).Coordinate(0)) / (n + 1), Graph(RawFace(i) - 1).Coordinate(1) + k * (Graph(RawFace(j) - 1).Coordinate(1) - Graph(RawFace(i) - 1).Coordinate(1)) / (n + 1), Graph(RawFace(i) - 1).Coordinate(2) + k * (Graph(RawFace(j) - 1).Coordinate(2) - Graph(RawFace(i) - 1).Coordinate(2)) / (n + 1))
                         ' When VertexHash already holds an equal vertex, the stored one is reused
-                        ' and CNT is left unchanged, because the decrement cancels the increment
-                        ' below.
+                        ' and SteinerPointCount is left unchanged, because the decrement cancels the
+                        ' increment below.
                         If VertexHash.ContainsKey(Points(k)) Then
                             Points(k) = Graph(VertexHash(Points(k)))
-                            CNT -= 1
+                            SteinerPointCount -= 1
                         Else
                             VertexHash.Add(Points(k), Points(k).Identity)
                             Graph.Add(Points(k))
                         End If
-                        CNT += 1
+                        SteinerPointCount += 1
                     Next
 
                     ' Consecutive points on the edge are linked both ways, so the subdivided edge
@@ -232,22 +232,22 @@ Public Class ProcessingItem
         FileReader.Close()
 
         Dim VertexPairDistance As Double = 0
-        Dim VertexPairDistanceCNT As Integer = 0
-        ' Steiner points are appended after all original vertices, so the first Graph.Count - CNT
+        Dim VertexPairCount As Integer = 0
+        ' Steiner points are appended last, so the first Graph.Count - SteinerPointCount
         ' entries are the originals. With no neighbors at all, the average below is 0 / 0, which
         ' gives NaN.
-        For i = 0 To Graph.Count - CNT - 1
+        For i = 0 To Graph.Count - SteinerPointCount - 1
             For j = 0 To Graph(i).Neighbors.Count - 1
                 VertexPairDistance = VertexPairDistance + Vertex.EuclideanDistance(Graph(i), Graph(i).Neighbors(j))
             Next
-            VertexPairDistanceCNT = VertexPairDistanceCNT + Graph(i).Neighbors.Count
+            VertexPairCount = VertexPairCount + Graph(i).Neighbors.Count
         Next
 
         Console.Append("Average vertex paris distance: ")
-        Console.AppendLine(VertexPairDistance / VertexPairDistanceCNT)
+        Console.AppendLine(VertexPairDistance / VertexPairCount)
 
         Console.Append("Total number of Steiner points: ")
-        Console.AppendLine(CNT)
+        Console.AppendLine(SteinerPointCount)
 
         Console.Append("Total number of vertices: ")
         Console.AppendLine(Graph.Count)
@@ -302,8 +302,7 @@ Public Class ProcessingItem
         Console.AppendLine("Completed.")
 
         MainPointer.Dispatcher.Invoke(New Stub(AddressOf RemoveFromQueue))
-        ' CNT, the Steiner point count, is what the infographic receives as VertexCount.
-        MainPointer.Dispatcher.Invoke(New InfoGenerator(AddressOf ShowInfographic), AverageElapseTime, CNT)
+        MainPointer.Dispatcher.Invoke(New InfoGenerator(AddressOf ShowInfographic), AverageElapseTime, SteinerPointCount)
 
         Dispatcher.Invoke(New Stub(AddressOf ShowTerminal))
 
@@ -501,10 +500,10 @@ Public Class ProcessingItem
         ' The walk from Source stops at Destination, whose predecessor is Nothing. That leaves
         ' Destination out, so it is added in front, giving Destination first and Source last.
         Dim ShortestCycleDecomposedByVertexSchema As New LinkedList(Of Vertex)
-        Dim PathConstructor_ As Vertex = Source
-        Do While PathConstructor_.Predecessor IsNot Nothing
-            ShortestCycleDecomposedByVertexSchema.AddFirst(PathConstructor_)
-            PathConstructor_ = PathConstructor_.Predecessor
+        Dim ReturnPathConstructor As Vertex = Source
+        Do While ReturnPathConstructor.Predecessor IsNot Nothing
+            ShortestCycleDecomposedByVertexSchema.AddFirst(ReturnPathConstructor)
+            ReturnPathConstructor = ReturnPathConstructor.Predecessor
         Loop
         ShortestCycleDecomposedByVertexSchema.AddFirst(Destination)
 
