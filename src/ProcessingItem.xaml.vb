@@ -261,9 +261,9 @@ Public Class ProcessingItem
         ' An Algorithm other than 1 or 2 runs nothing and leaves every time at 0.
         Select Case Algorithm
             Case Is = 1
-                AverageElapseTime = FindApproximateShortestPath(Graph.AsEnumerable, MinVertex, MaxVertex, True)
+                AverageElapseTime = FindApproximateShortestPath(Graph, MinVertex, MaxVertex, True)
             Case Is = 2
-                AverageElapseTime = FindApproximateShortestCycle(Graph.AsEnumerable, MinVertex, MaxVertex, True)
+                AverageElapseTime = FindApproximateShortestCycle(Graph, MinVertex, MaxVertex, True)
             Case Else
         End Select
 
@@ -278,13 +278,13 @@ Public Class ProcessingItem
 
             Select Case Algorithm
                 Case Is = 1
-                    Dim RuntimeAsMilliseconds As Double = FindApproximateShortestPath(Graph.AsEnumerable, MinVertex, MaxVertex, False)
+                    Dim RuntimeAsMilliseconds As Double = FindApproximateShortestPath(Graph, MinVertex, MaxVertex, False)
 
                     Console.AppendLine(RuntimeAsMilliseconds & " ms")
                     AverageElapseTime += RuntimeAsMilliseconds
 
                 Case Is = 2
-                    Dim RuntimeAsMilliseconds As Double = FindApproximateShortestCycle(Graph.AsEnumerable, MinVertex, MaxVertex, False)
+                    Dim RuntimeAsMilliseconds As Double = FindApproximateShortestCycle(Graph, MinVertex, MaxVertex, False)
 
                     Console.AppendLine(RuntimeAsMilliseconds & " ms")
                     AverageElapseTime += RuntimeAsMilliseconds
